@@ -56,7 +56,7 @@ Public Class DepartmentService
     Function GetDepartmentName(departmentId As Integer) As String
         ' The argument check runs before Value is read. If the check throws, the department
         ' processor is never created.
-        Argument.IsNumericAndGreaterThanZero(departmentId, CStr(departmentId))
+        Argument.IsNumericAndGreaterThanZero(departmentId, NameOf(departmentId))
         Return _departmentProcessor.Value.GetDepartmentName(departmentId)
     End Function
     Function GetDepartmentsThatResetIncrementalAnnually() As List(Of String)
