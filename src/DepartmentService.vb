@@ -73,9 +73,9 @@ Public Class DepartmentService
     End Sub
     Function GetDepartmentsForSelection(criteria As Criteria.DepartmentCriteria) As List(Of POCO.Lookups.StandardComboBoxItem)
         Dim _criteria = New Criteria.DepartmentCriteria
-        ' The list sent to the processor always starts with a blank item.
+        ' Without the caller's criteria, the list sent to the processor starts with a blank item.
         _criteria.IncludeBlankItemFirst = True
-        Return _departmentProcessor.Value.GetDepartmentsForSelection(_criteria)
+        Return _departmentProcessor.Value.GetDepartmentsForSelection(If(criteria, _criteria))
     End Function
     Function SaveDepartment(department As POCO.Department, doValidation As Boolean) As List(Of ValidationItem)
         Return _departmentProcessor.Value.SaveDepartment(department, doValidation)

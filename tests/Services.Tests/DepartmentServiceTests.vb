@@ -9,7 +9,8 @@ Public Class DepartmentServiceTests
         Assert.Equal(("Vitals", 1, True), (info.Department.Name, info.Department.NextAvailableDocumentNumber, info.Department.ResetIncrementalAnnually))
         Assert.Equal({"Deed", "Lien"}, info.Instruments.Select(Function(instrument) instrument.Text))
         Assert.Equal(("Land,Vitals", "Vitals"), (Names(service.GetDepartmentsList()), service.GetDepartmentName(1)))
-        Assert.Equal({(0, ""), (2, "Land"), (1, "Vitals")}, service.GetDepartmentsForSelection(New DepartmentCriteria()).Select(Function(item) (item.Value, item.Text)))
+        Assert.Equal({(0, ""), (2, "Land"), (1, "Vitals")}, service.GetDepartmentsForSelection(Nothing).Select(Function(item) (item.Value, item.Text)))
+        Assert.Equal({"Land", "Vitals"}, service.GetDepartmentsForSelection(New DepartmentCriteria()).Select(Function(item) item.Text))
     End Sub
 
     <Fact>
