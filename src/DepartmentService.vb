@@ -72,10 +72,10 @@ Public Class DepartmentService
         _departmentProcessor.Value.ResetNextAvailableDocumentNumberForApplicableDepartments()
     End Sub
     Function GetDepartmentsForSelection(criteria As Criteria.DepartmentCriteria) As List(Of POCO.Lookups.StandardComboBoxItem)
-        Dim _criteria = New Criteria.DepartmentCriteria
+        Dim defaultCriteria = New Criteria.DepartmentCriteria
         ' Without the caller's criteria, the list sent to the processor starts with a blank item.
-        _criteria.IncludeBlankItemFirst = True
-        Return _departmentProcessor.Value.GetDepartmentsForSelection(If(criteria, _criteria))
+        defaultCriteria.IncludeBlankItemFirst = True
+        Return _departmentProcessor.Value.GetDepartmentsForSelection(If(criteria, defaultCriteria))
     End Function
     Function SaveDepartment(department As POCO.Department, doValidation As Boolean) As List(Of ValidationItem)
         Return _departmentProcessor.Value.SaveDepartment(department, doValidation)
