@@ -59,7 +59,6 @@ Public Class CustomerService
     End Function
     Function GetCustomerListInitializationInfo(userId As Integer) As POCO.InitializationInfo.CustomerListInitializationInfo
         Dim initializationInfo As New POCO.InitializationInfo.CustomerListInitializationInfo()
-        Dim criteria As New Criteria.CustomerCriteria()
         initializationInfo.EditCustomerInitializationInfo = New POCO.InitializationInfo.EditCustomerInitializationInfo()
         ' One group list serves both the edit info and the list screen. The assignment further
         ' down shares the same List instance, so changing one changes the other.
@@ -67,7 +66,7 @@ Public Class CustomerService
         initializationInfo.EditCustomerInitializationInfo.StateSelections = _utilitiesProcessor.Value.GetStatesForSelection(True)
         ' A new CustomerCriteria with no properties set loads customers using the criteria's
         ' defaults.
-        initializationInfo.Customers = _customerProcessor.Value.GetCustomers(criteria)
+        initializationInfo.Customers = _customerProcessor.Value.GetCustomers(New Criteria.CustomerCriteria())
         initializationInfo.GroupSelections = initializationInfo.EditCustomerInitializationInfo.GroupSelections
 
         initializationInfo.GridViewSettings = _utilitiesProcessor.Value.GetOption(New Criteria.OptionCriteria() With {.OptionKey = "customer_grid_view_settings", .UserId = userId})
